@@ -54,6 +54,77 @@ namespace MSPROPSHELLLib {
         [MethodImpl(MethodImplOptions.InternalCall)]
         [DispId(7)]
         public virtual extern void Refresh();
+        [DispId(8)]
+        public virtual extern int PageCount {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(8)]
+            get;
+        }
+        [DispId(9)]
+        public virtual extern bool AutoRefresh {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(9)]
+            get;
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(9)]
+            set;
+        }
+        [DispId(10)]
+        public virtual extern int PageIndex {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(10)]
+            get;
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(10)]
+            set;
+        }
+        [DispId(11)]
+        public virtual extern PSSTYLE Style {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(11)]
+            get;
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(11)]
+            set;
+        }
+        [DispId(12)]
+        public virtual extern int LocaleID {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(12)]
+            get;
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(12)]
+            set;
+        }
+        [DispId(13)]
+        public virtual extern int ApplyIndex {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(13)]
+            get;
+        }
+        [DispId(14)]
+        public virtual extern bool InitNew {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(14)]
+            get;
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(14)]
+            set;
+        }
+        [DispId(15)]
+        public virtual extern short TabWidth {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(15)]
+            get;
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(15)]
+            set;
+        }
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        [SpecialName]
+        [DispId(16)]
+        [return: MarshalAs(UnmanagedType.BStr)]
+        public virtual extern string get_PageTitle([In()] int Index);
         /// <summary>
         /// SpecialName with the get_ prefix marks this as the getter of an indexed PageHasHelp
         /// property rather than a plain method.
@@ -68,6 +139,15 @@ namespace MSPROPSHELLLib {
         [MethodImpl(MethodImplOptions.InternalCall)]
         [DispId(18)]
         public virtual extern void ShowPageHelp([In()] int Index);
+        [DispId(19)]
+        public virtual extern bool IsDirty {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(19)]
+            get;
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(19)]
+            set;
+        }
         [MethodImpl(MethodImplOptions.InternalCall)]
         [DispId(20)]
         public virtual extern void ResetBag();
@@ -89,6 +169,8 @@ namespace MSPROPSHELLLib {
         [MethodImpl(MethodImplOptions.InternalCall)]
         [DispId(25)]
         public virtual extern void ModifyProperty([In()] int lIDRecepient, [In()] [MarshalAs(UnmanagedType.BStr)] string bstrValue, [In()] int lParam1, [In()] [MarshalAs(UnmanagedType.Struct)] object @var);
+        public virtual extern event _IMSPropShellEvents_OnPageChangingEventHandler OnPageChanging;
+        public virtual extern event _IMSPropShellEvents_OnPageChangedEventHandler OnPageChanged;
     }
     
     /// <summary>
@@ -161,6 +243,77 @@ namespace MSPROPSHELLLib {
         [MethodImpl(MethodImplOptions.InternalCall)]
         [DispId(7)]
         void Refresh();
+        [DispId(8)]
+        int PageCount {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(8)]
+            get;
+        }
+        [DispId(9)]
+        bool AutoRefresh {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(9)]
+            get;
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(9)]
+            set;
+        }
+        [DispId(10)]
+        int PageIndex {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(10)]
+            get;
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(10)]
+            set;
+        }
+        [DispId(11)]
+        PSSTYLE Style {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(11)]
+            get;
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(11)]
+            set;
+        }
+        [DispId(12)]
+        int LocaleID {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(12)]
+            get;
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(12)]
+            set;
+        }
+        [DispId(13)]
+        int ApplyIndex {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(13)]
+            get;
+        }
+        [DispId(14)]
+        bool InitNew {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(14)]
+            get;
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(14)]
+            set;
+        }
+        [DispId(15)]
+        short TabWidth {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(15)]
+            get;
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(15)]
+            set;
+        }
+        [MethodImpl(MethodImplOptions.InternalCall)]
+        [SpecialName]
+        [DispId(16)]
+        [return: MarshalAs(UnmanagedType.BStr)]
+        string get_PageTitle([In()] int Index);
         [MethodImpl(MethodImplOptions.InternalCall)]
         [SpecialName]
         [DispId(17)]
@@ -168,6 +321,15 @@ namespace MSPROPSHELLLib {
         [MethodImpl(MethodImplOptions.InternalCall)]
         [DispId(18)]
         void ShowPageHelp([In()] int Index);
+        [DispId(19)]
+        bool IsDirty {
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(19)]
+            get;
+            [MethodImpl(MethodImplOptions.InternalCall)]
+            [DispId(19)]
+            set;
+        }
         [MethodImpl(MethodImplOptions.InternalCall)]
         [DispId(20)]
         void ResetBag();
@@ -188,6 +350,39 @@ namespace MSPROPSHELLLib {
         void ModifyProperty([In()] int lIDRecepient, [In()] [MarshalAs(UnmanagedType.BStr)] string bstrValue, [In()] int lParam1, [In()] [MarshalAs(UnmanagedType.Struct)] object @var);
     }
     
+    /// <summary>
+    /// Coclass interface: .NET code writes new MSPropShell() and gets an MSPropShellClass.
+    /// </summary>
+    [Guid("119338AA-F278-47CC-9F88-500E86510B66")]
+    [CoClass(typeof(MSPropShellClass))]
+    [ComImport()]
+    public interface MSPropShell : IMSPropShell, _IMSPropShellEvents_Event {
+    }
+
+    /// <summary>
+    /// The class's events; the runtime hands += and -= on them to the event provider.
+    /// </summary>
+    [ComEventInterface(typeof(_IMSPropShellEvents), typeof(_IMSPropShellEvents_EventProvider))]
+    [ComVisible(false)]
+    public interface _IMSPropShellEvents_Event {
+        event _IMSPropShellEvents_OnPageChangingEventHandler OnPageChanging;
+        event _IMSPropShellEvents_OnPageChangedEventHandler OnPageChanged;
+    }
+
+    /// <summary>
+    /// The events of _IMSPropShellEvents_Event, each accessor calling the add_ or remove_ method.
+    /// </summary>
+    internal sealed partial class _IMSPropShellEvents_EventProvider {
+        event _IMSPropShellEvents_OnPageChangingEventHandler _IMSPropShellEvents_Event.OnPageChanging {
+            add { add_OnPageChanging(value); }
+            remove { remove_OnPageChanging(value); }
+        }
+        event _IMSPropShellEvents_OnPageChangedEventHandler _IMSPropShellEvents_Event.OnPageChanged {
+            add { add_OnPageChanged(value); }
+            remove { remove_OnPageChanged(value); }
+        }
+    }
+
     internal sealed partial class _IMSPropShellEvents_EventProvider : _IMSPropShellEvents_Event, IDisposable {
         
         // Connection point container
@@ -374,12 +569,10 @@ namespace MSPROPSHELLLib {
     /// Delegate that .NET code attaches for the changing event. Because bAllow is passed by ref, a
     /// handler can set it to refuse the switch.
     /// </summary>
-    [TypeLibType(TypeLibTypeFlags.FHidden)]
     [ComVisible(false)]
     public delegate void _IMSPropShellEvents_OnPageChangingEventHandler([In()] int Index, [In()] [Out()] ref bool bAllow);
 
     [ComVisible(false)]
-    [TypeLibType(TypeLibTypeFlags.FHidden)]
     public delegate void _IMSPropShellEvents_OnPageChangedEventHandler([In()] int Index);
     
     /// <summary>
