@@ -39,6 +39,7 @@ Public Class PriteLioTests
     Public Sub Dispose() Implements IDisposable.Dispose
         If program IsNot Nothing AndAlso Not program.HasExited Then program.Kill()
         listener.Close()
+        Directory.Delete(folder, True)
     End Sub
 
     Private Sub Serve()
