@@ -438,6 +438,9 @@ namespace MSPROPSHELLLib {
         public void remove_OnPageChanged(_IMSPropShellEvents_OnPageChangedEventHandler D) {
             System.Threading.Monitor.Enter(this);
             try {
+                if ((m_aEventSinkHelpers == null)) {
+                    return;
+                }
                 // The count is read before any removal, so a value of one below means the matched
                 // sink was the only one left. For example, with one changed handler and one
                 // changing handler attached, removing the first sees 2 and keeps the connection,
@@ -501,6 +504,9 @@ namespace MSPROPSHELLLib {
         public void remove_OnPageChanging(_IMSPropShellEvents_OnPageChangingEventHandler D) {
             System.Threading.Monitor.Enter(this);
             try {
+                if ((m_aEventSinkHelpers == null)) {
+                    return;
+                }
                 int tmp_Counter = m_aEventSinkHelpers.Count;
                 int tmp_Counter2 = 0;
                 if ((tmp_Counter2 < tmp_Counter)) {

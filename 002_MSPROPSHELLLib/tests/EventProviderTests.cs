@@ -4,8 +4,8 @@ namespace MSPROPSHELLLib.Tests
     using Xunit;
 
     // The provider is created over the stand-in as the runtime does over the COM control. Each test
-    // keeps a sink advised to its end: the release of the last sink's connection point
-    // (Marshal.ReleaseComObject) refuses a managed object on Mono.
+    // that adds a handler keeps a sink advised to its end: the release of the last sink's connection
+    // point (Marshal.ReleaseComObject) refuses a managed object on Mono.
     public class EventProviderTests
     {
         private readonly MSPropShellEventSource control = new MSPropShellEventSource();
@@ -41,6 +41,13 @@ namespace MSPROPSHELLLib.Tests
 
             Assert.True(control.SwitchPage(1));
             Assert.Equal(new[] { "changing 1" }, calls);
+        }
+
+        [Fact]
+        public void RemovingAHandlerBeforeAnyWasAddedDoesNothing()
+        {
+            events.OnPageChanged -= Changed;
+            events.OnPageChanging -= (int index, ref bool allow) => { };
         }
 
         [Fact]
