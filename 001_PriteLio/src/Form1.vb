@@ -36,7 +36,7 @@ Public Class Form1
         ' once the download has finished, this event will be called
         myWebClient.Dispose()
         myWebClient = Nothing
-        If Not IO.File.Exists(SaveDownloadLocation) Then
+        If (Not IsNothing(e.Error) And Not e.Cancelled) Or Not IO.File.Exists(SaveDownloadLocation) Then
             Application.Exit()
             Exit Sub
         End If

@@ -19,6 +19,7 @@ Public Class PriteLioTests
     Private ReadOnly output As New StringBuilder
     Private update As Byte()
     Private slow As Boolean = False
+    Private missing As Boolean = False
     Private requests As Integer = 0
     Private program As Process
 
@@ -51,6 +52,8 @@ Public Class PriteLioTests
                 If context.Request.Url.AbsolutePath = "/pointer" Then
                     Dim text As Byte() = Encoding.ASCII.GetBytes(baseUrl & "update")
                     response.OutputStream.Write(text, 0, text.Length)
+                ElseIf missing Then
+                    response.StatusCode = 404
                 ElseIf slow Then
                     ' one kilobyte a tenth of a second, for a minute at most
                     response.ContentLength64 = 600 * 1024
@@ -150,6 +153,17 @@ Public Class PriteLioTests
         Assert.False(program.HasExited)
         Click("OK")
         Assert.True(program.WaitForExit(60000))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateThatFailsToDownloadIsNotStarted()
+        missing = True
+        Dim saved As String = Path.Combine(folder, "saved.exe")
+        File.WriteAllBytes(saved, update)
+        StartPriteLio(baseUrl & "pointer", saved)
+
+        Assert.True(program.WaitForExit(60000))
+        Assert.DoesNotContain("Process:Start", Printed())
     End Sub
 
     <Fact>
