@@ -393,15 +393,12 @@ namespace MSPROPSHELLLib {
         private System.Runtime.InteropServices.UCOMIConnectionPoint m_ConnectionPoint;
         
         /// <summary>
-        /// Asks the container for the connection point identified by the GUID built from the byte
-        /// array, then starts an empty sink list. It is called only when no connection point is
-        /// held.
+        /// Asks the container for the connection point of _IMSPropShellEvents, then starts an
+        /// empty sink list. It is called only when no connection point is held.
         /// </summary>
         private void Init() {
-            System.Runtime.InteropServices.UCOMIConnectionPoint pCP = null;
-            System.Guid tmp_guid = new System.Guid(new byte[] { 0xea, 0xd1, 0x8a, 0xdf, 0xaa, 0xfc, 0x55, 0x44, 0x87, 0x72, 0xb4, 0xf5, 0x39, 0x48, 0x8e, 0xe3 });
-            m_ConnectionPointContainer.FindConnectionPoint(ref tmp_guid, out pCP);
-            m_ConnectionPoint = ((System.Runtime.InteropServices.UCOMIConnectionPoint)(pCP));
+            System.Guid eventsGuid = typeof(_IMSPropShellEvents).GUID;
+            m_ConnectionPointContainer.FindConnectionPoint(ref eventsGuid, out m_ConnectionPoint);
             this.m_aEventSinkHelpers = new System.Collections.ArrayList();
         }
         
@@ -416,17 +413,15 @@ namespace MSPROPSHELLLib {
                 // A null connection point means either that no handler was ever added or that the
                 // last one was removed. In both cases Init rebuilds the connection point and the
                 // list.
-                if ((((System.Runtime.InteropServices.UCOMIConnectionPoint)(m_ConnectionPoint)) == null)) {
+                if ((m_ConnectionPoint == null)) {
                     this.Init();
                 }
-                _IMSPropShellEvents_SinkHelper tmp_EventSink = new _IMSPropShellEvents_SinkHelper();
-                int tmp_Cookie = 0;
+                _IMSPropShellEvents_SinkHelper eventSink = new _IMSPropShellEvents_SinkHelper();
                 // Advise registers the sink with the component and returns the cookie that
                 // remove_OnPageChanged later hands to Unadvise.
-                m_ConnectionPoint.Advise(tmp_EventSink, out tmp_Cookie);
-                tmp_EventSink.m_dwCookie = tmp_Cookie;
-                tmp_EventSink.m_OnPageChangedDelegate = D;
-                this.m_aEventSinkHelpers.Add(tmp_EventSink);
+                m_ConnectionPoint.Advise(eventSink, out eventSink.m_dwCookie);
+                eventSink.m_OnPageChangedDelegate = D;
+                this.m_aEventSinkHelpers.Add(eventSink);
             }
             finally {
                 System.Threading.Monitor.Exit(this);
@@ -445,31 +440,31 @@ namespace MSPROPSHELLLib {
                 // sink was the only one left. For example, with one changed handler and one
                 // changing handler attached, removing the first sees 2 and keeps the connection,
                 // and removing the second later sees 1 and releases it.
-                int tmp_Counter = m_aEventSinkHelpers.Count;
-                int tmp_Counter2 = 0;
-                if ((tmp_Counter2 < tmp_Counter)) {
+                int sinkCount = m_aEventSinkHelpers.Count;
+                int sinkIndex = 0;
+                if ((sinkIndex < sinkCount)) {
                     do {
-                        _IMSPropShellEvents_SinkHelper tmp_EventSink = ((_IMSPropShellEvents_SinkHelper)(m_aEventSinkHelpers[tmp_Counter2]));
+                        _IMSPropShellEvents_SinkHelper eventSink = ((_IMSPropShellEvents_SinkHelper)(m_aEventSinkHelpers[sinkIndex]));
                         // Only sinks carrying a changed delegate are compared, by delegate
                         // equality, so a changing sink is never removed here. Only the first match
                         // is removed, so a delegate added twice needs two removals.
-                        if (((tmp_EventSink.m_OnPageChangedDelegate != null) && tmp_EventSink.m_OnPageChangedDelegate.Equals(D))) {
-                            m_aEventSinkHelpers.RemoveAt(tmp_Counter2);
+                        if (((eventSink.m_OnPageChangedDelegate != null) && eventSink.m_OnPageChangedDelegate.Equals(D))) {
+                            m_aEventSinkHelpers.RemoveAt(sinkIndex);
                             // Unadvise with the stored cookie stops the component calling this
                             // sink.
-                            m_ConnectionPoint.Unadvise(tmp_EventSink.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(eventSink.m_dwCookie);
                             // When this was the last sink, the connection point's COM reference is
                             // released and both fields are cleared, so the next add starts again
                             // through Init.
-                            if ((tmp_Counter <= 1)) {
+                            if ((sinkCount <= 1)) {
                                 System.Runtime.InteropServices.Marshal.ReleaseComObject(m_ConnectionPoint);
                                 m_ConnectionPoint = null;
                                 m_aEventSinkHelpers = null;
                             }
                             break;
                         }
-                        tmp_Counter2 = (tmp_Counter2 + 1);
-                    } while ((tmp_Counter2 < tmp_Counter));
+                        sinkIndex = (sinkIndex + 1);
+                    } while ((sinkIndex < sinkCount));
                 }
             }
             finally {
@@ -482,17 +477,15 @@ namespace MSPROPSHELLLib {
         public void add_OnPageChanging(_IMSPropShellEvents_OnPageChangingEventHandler D) {
             System.Threading.Monitor.Enter(this);
             try {
-                if ((((System.Runtime.InteropServices.UCOMIConnectionPoint)(m_ConnectionPoint)) == null)) {
+                if ((m_ConnectionPoint == null)) {
                     this.Init();
                 }
                 // Same steps as add_OnPageChanged, except the new sink carries only the changing
                 // delegate, so it forwards veto requests and ignores page-changed calls.
-                _IMSPropShellEvents_SinkHelper tmp_EventSink = new _IMSPropShellEvents_SinkHelper();
-                int tmp_Cookie = 0;
-                m_ConnectionPoint.Advise(tmp_EventSink, out tmp_Cookie);
-                tmp_EventSink.m_dwCookie = tmp_Cookie;
-                tmp_EventSink.m_OnPageChangingDelegate = D;
-                this.m_aEventSinkHelpers.Add(tmp_EventSink);
+                _IMSPropShellEvents_SinkHelper eventSink = new _IMSPropShellEvents_SinkHelper();
+                m_ConnectionPoint.Advise(eventSink, out eventSink.m_dwCookie);
+                eventSink.m_OnPageChangingDelegate = D;
+                this.m_aEventSinkHelpers.Add(eventSink);
             }
             finally {
                 System.Threading.Monitor.Exit(this);
@@ -507,26 +500,26 @@ namespace MSPROPSHELLLib {
                 if ((m_aEventSinkHelpers == null)) {
                     return;
                 }
-                int tmp_Counter = m_aEventSinkHelpers.Count;
-                int tmp_Counter2 = 0;
-                if ((tmp_Counter2 < tmp_Counter)) {
+                int sinkCount = m_aEventSinkHelpers.Count;
+                int sinkIndex = 0;
+                if ((sinkIndex < sinkCount)) {
                     do {
-                        _IMSPropShellEvents_SinkHelper tmp_EventSink = ((_IMSPropShellEvents_SinkHelper)(m_aEventSinkHelpers[tmp_Counter2]));
+                        _IMSPropShellEvents_SinkHelper eventSink = ((_IMSPropShellEvents_SinkHelper)(m_aEventSinkHelpers[sinkIndex]));
                         // Matches only sinks that hold a changing delegate. It otherwise follows
                         // remove_OnPageChanged, including releasing the connection point when the
                         // list held a single sink.
-                        if (((tmp_EventSink.m_OnPageChangingDelegate != null) && tmp_EventSink.m_OnPageChangingDelegate.Equals(D))) {
-                            m_aEventSinkHelpers.RemoveAt(tmp_Counter2);
-                            m_ConnectionPoint.Unadvise(tmp_EventSink.m_dwCookie);
-                            if ((tmp_Counter <= 1)) {
+                        if (((eventSink.m_OnPageChangingDelegate != null) && eventSink.m_OnPageChangingDelegate.Equals(D))) {
+                            m_aEventSinkHelpers.RemoveAt(sinkIndex);
+                            m_ConnectionPoint.Unadvise(eventSink.m_dwCookie);
+                            if ((sinkCount <= 1)) {
                                 System.Runtime.InteropServices.Marshal.ReleaseComObject(m_ConnectionPoint);
                                 m_ConnectionPoint = null;
                                 m_aEventSinkHelpers = null;
                             }
                             break;
                         }
-                        tmp_Counter2 = (tmp_Counter2 + 1);
-                    } while ((tmp_Counter2 < tmp_Counter));
+                        sinkIndex = (sinkIndex + 1);
+                    } while ((sinkIndex < sinkCount));
                 }
             }
             finally {
