@@ -32,7 +32,7 @@ Public Class Form1
     End Sub
 
     
-    Private Sub myWebClient_DownloadFileCompleted1(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs) Handles myWebClient.DownloadFileCompleted
+    Private Sub myWebClient_DownloadFileCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs) Handles myWebClient.DownloadFileCompleted
         ' once the download has finished, this event will be called
         myWebClient.Dispose()
         myWebClient = Nothing
